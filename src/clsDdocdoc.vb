@@ -265,7 +265,7 @@ Public Class clsDdocdoc
         jrQuery &= " AND doctor_etc3 <> '1' ORDER BY doctor_code ASC, doctor_ymd DESC "
 
 
-        Dim dt As DataTable = My_SELECT(myCon, jrQuery, WSREC.DBDir)
+        Dim dt As DataTable = My_SELECT(con, jrQuery, WSREC.DBDir)
         If dt.Rows.Count <> 0 Then
             Dim doname As String
             Dim doCode As String
@@ -507,7 +507,7 @@ Public Class clsDdocdoc
                 strsql = String.Format(" UPDATE jd SET jd_etc18 = '{0}'
                      WHERE jd_chart = '{1}' and jd_ymd = '{2}' and jd_etc15 = '{3}' ", SqlText(dTransactionId), SqlText(chart), SqlText(jdYmd), SqlText(JupsuID))
 
-                My_EXECUTE(myCon, strsql, WSREC.DBDir)
+                My_EXECUTE(con, strsql, WSREC.DBDir)
 
             End Using
             request.Abort()

@@ -1,12 +1,12 @@
 Imports System.IO
 Imports System.Net
 Imports Newtonsoft.Json.Linq
-Imports cspModCommon.modCommon
+Imports pelnodexModCommon.modCommon
 Imports MySql.Data.MySqlClient
 
 Public Class frmDdocdoc
 
-    Friend cUsrR As cspVarSetup.clsVarSetup.userRecord = New cspVarSetup.clsVarSetup.userRecord
+    Friend cUsrR As pelnodexVarSetup.clsVarSetup.userRecord = New pelnodexVarSetup.clsVarSetup.userRecord
     Public myCon
     Public AccessToken As String
     Public APIUrl As String
