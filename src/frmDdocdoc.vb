@@ -145,7 +145,7 @@ Public Class frmDdocdoc
         Dim cSuname As String
         Dim Jumin As String
         Dim Ymd As String = DateTime.Now.ToString("yyyyMMdd")
-        Dim Time As String = DateTime.Now.ToString("hhmmss")
+        Dim Time As String = DateTime.Now.ToString("HHmmss")
         Dim Kwamok As String
         Dim saup As String
         Dim singyu As String
