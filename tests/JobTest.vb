@@ -10,8 +10,8 @@ Imports pelnodexModCommon
 
 ''' <summary>
 ''' Does the EMR's part as the example does (the connection to cs2002, the settings, a signed-in
-''' clsDdocdoc) on emptied tables and an emptied stand-in, and sets up and reads back what the jobs
-''' use. run.sh hands the stand-in's address and login over in the environment.
+''' clsDdocdoc) on tables and a stand-in that are emptied before and after each test, and sets up
+''' and reads back what the jobs use. run.sh hands the stand-in's address and login over in the environment.
 ''' </summary>
 Public MustInherit Class JobTest
     Implements IDisposable
@@ -32,6 +32,18 @@ Public MustInherit Class JobTest
         Ddocdoc.con = Con
         Ddocdoc.APIUrl = Url
         Ddocdoc.Auth(Env("HOSPITAL_ID"), Env("HOSPITAL_PW"), Env("EMR_KEY"))
+        Empty()
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        For Each form In Application.OpenForms.OfType(Of dranoNor.frmDdocdoc)().ToArray()
+            form.Close()
+        Next
+        Empty()
+        Con.Close()
+    End Sub
+
+    Private Sub Empty()
         For Each table In {"wj", "bh", "jd", "tempwj", "yk", "doctor", "kt"}
             Execute("DELETE FROM " & table)
         Next
@@ -41,13 +53,6 @@ Public MustInherit Class JobTest
         For Each job In Service("GET", "/api/v1/jobs")
             Service("DELETE", "/api/v1/jobs/" & CStr(job("_id")))
         Next
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        For Each form In Application.OpenForms.OfType(Of dranoNor.frmDdocdoc)().ToArray()
-            form.Close()
-        Next
-        Con.Close()
     End Sub
 
     Protected Shared Function Env(name As String) As String
