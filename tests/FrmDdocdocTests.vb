@@ -11,18 +11,27 @@ Public Class FrmDdocdocTests
         Assert.NotNull(CType(FormMember(form, "NotifyIcon1"), NotifyIcon).Icon)
         Assert.True(CType(FormMember(form, "Timer1"), Timer).Enabled)
 
-        form.GetType().GetMethod("NotifyIcon1_MouseUp", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).
-            Invoke(form, {Nothing, New MouseEventArgs(MouseButtons.Right, 1, 0, 0, 0)})
+        FormEvent(form, "NotifyIcon1_MouseUp", New MouseEventArgs(MouseButtons.Right, 1, 0, 0, 0))
         Dim menu = CType(FormMember(form, "MenuStrip"), ContextMenuStrip)
         Assert.True(menu.Visible)
         menu.Items(0).PerformClick()
         Assert.True(form.IsDisposed)
     End Sub
 
-    ''' <summary>Runs the form's poll of the jobs; no message box may come up.</summary>
+    ''' <summary>Runs the form's timer tick, which polls the jobs; no message box may come up.</summary>
     Private Sub PollJobs()
         Dim form = ShowForm()
-        Assert.Null(MessageShown(Sub() form.JopsAPI()))
+        Assert.Null(MessageShown(Sub() FormEvent(form, "Timer1_Tick", EventArgs.Empty)))
+    End Sub
+
+    <Fact>
+    Public Sub TimerTick_PollsOnlyOnAPCThatTakesReceptions()
+        QueueJob("NEW_RECEIPT", "r0", "user-0", "D1", True)
+        WSREC.DdocdocUsePC = "N"
+        PollJobs()
+        Assert.Single(Service("GET", "/api/v1/jobs"))
+        WSREC.DdocdocUsePC = "Y"
+        PollJobs()
         Assert.Empty(Service("GET", "/api/v1/jobs"))
     End Sub
 
@@ -48,6 +57,7 @@ Public Class FrmDdocdocTests
         Dim receipt = Service("GET", "/api/v1/receipts/r1")
         Assert.Equal("CONFIRM", CStr(receipt("state")))
         Assert.Equal(1, CInt(receipt("treatWaiting")))
+        Assert.Empty(Service("GET", "/api/v1/jobs"))
     End Sub
 
     <Fact>

@@ -11,7 +11,8 @@ Imports pelnodexModCommon
 ''' <summary>
 ''' Does the EMR's part as the example does (the connection to cs2002, the settings, a signed-in
 ''' clsDdocdoc) on tables and a stand-in that are emptied before and after each test, and sets up
-''' and reads back what the jobs use. run.sh hands the stand-in's address and login over in the environment.
+''' and reads back what the jobs use. run.sh hands the stand-in's address and login over in the
+''' environment.
 ''' </summary>
 Public MustInherit Class JobTest
     Implements IDisposable
@@ -117,10 +118,15 @@ Public MustInherit Class JobTest
         Return Application.OpenForms.OfType(Of dranoNor.frmDdocdoc)().Last()
     End Function
 
-    ''' <summary>A Friend or Private member of the form, which the tests reach as the form's events do.</summary>
+    ''' <summary>A Friend member of the form, which the tests reach as the form's events do.</summary>
     Protected Shared Function FormMember(form As Form, name As String) As Object
         Return form.GetType().GetProperty(name, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(form)
     End Function
+
+    ''' <summary>Raises one of the form's Private event handlers, as its tray icon or timer would.</summary>
+    Protected Shared Sub FormEvent(form As Form, handler As String, e As EventArgs)
+        form.GetType().GetMethod(handler, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(form, {Nothing, e})
+    End Sub
 
     ''' <summary>
     ''' Runs action and closes any message box that it shows, so that no test hangs on one.
