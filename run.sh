@@ -17,11 +17,13 @@ X=""
 mysqladmin ping >/dev/null 2>&1 || service mariadb start
 mysql < stubs/cs2002.sql
 
-dotnet build stubs/reception -v q -nologo
-mono stubs/reception/bin/Debug/net48/Reception.exe "${RECEPTION_URL##*:}" "$HOSPITAL_ID" "$HOSPITAL_PW" "$EMR_KEY" "$YOYANGNO,click001" &
-reception=$!
-trap 'kill $reception' EXIT
-until (exec 3<>"/dev/tcp/127.0.0.1/${RECEPTION_URL##*:}") 2>/dev/null; do sleep 0.2; done
+listening() { (exec 3<>"/dev/tcp/127.0.0.1/${RECEPTION_URL##*:}") 2>/dev/null; }
+if ! listening; then
+  dotnet build stubs/reception -v q -nologo
+  mono stubs/reception/bin/Debug/net48/Reception.exe "${RECEPTION_URL##*:}" "$HOSPITAL_ID" "$HOSPITAL_PW" "$EMR_KEY" "$YOYANGNO,click001" &
+  trap "kill $!" EXIT
+  until listening; do sleep 0.2; done
+fi
 
 case "${1:-}" in
 test)
