@@ -157,8 +157,8 @@ Public Class clsDdocdoc
                 Dim reqStream As Stream = .GetRequestStream()
                 reqStream.Write(bytes, 0, bytes.Length)
                 reqStream.Close()
-                ' The request is aborted without reading a response, so True only means the body
-                ' was written.
+                ' True once the service has answered; a rejection throws and gives False.
+                .GetResponse().Close()
                 request.Abort()
                 Return True
             End With
@@ -545,7 +545,7 @@ Public Class clsDdocdoc
     End Sub
 
     ''' <summary>
-    ''' Any failure while sending or reading the response returns False. Nothing is rethrown.
+    ''' Any failure while sending or reading the response aborts the request and is rethrown to the caller.
     ''' </summary>
     Public Function SendAPI(URL As String, Body As String, Method As String) As Boolean
 
@@ -582,7 +582,7 @@ Public Class clsDdocdoc
 
         Catch
             request.Abort()
-            Return False
+            Throw
 
         End Try
 

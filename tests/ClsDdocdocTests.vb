@@ -32,6 +32,7 @@ Public Class ClsDdocdocTests
         Dim settings = Service("GET", "/api/v1/settings")
         Assert.True(CBool(settings("useReceipt")))
         Assert.False(CBool(settings("useReservation")))
+        Assert.False(Ddocdoc.hospitalSetting("expired"))
     End Sub
 
     <Fact>
@@ -53,6 +54,11 @@ Public Class ClsDdocdocTests
         Next
         Assert.True(Ddocdoc.JinryoDel({"D1", "D2", "D3"}, 2))
         Assert.Equal({"D3"}, TreatmentKeys())
+
+        ' The service no longer has D1: the rejected delete is shown and reported.
+        Dim deleted As Boolean = True
+        Assert.NotNull(MessageShown(Sub() deleted = Ddocdoc.JinryoDel({"D1"}, 1)))
+        Assert.False(deleted)
     End Sub
 
     Private Function TreatmentKeys() As String()
@@ -79,6 +85,17 @@ Public Class ClsDdocdocTests
         Assert.Equal("이의사", CStr(items(1)("title")))
         Assert.Equal("과02", CStr(items(1)("subject")))
         Assert.True(CBool(items(1)("useReceipt")))
+
+        ' With a token that the service no longer takes, the failed add is shown and reported.
+        AddDoctor("D3", "박의사")
+        Dim token As String = Ddocdoc.AccessToken
+        Ddocdoc.AccessToken = "expired"
+        Dim synced As Boolean = True
+        Dim shown As String = MessageShown(Sub() synced = Ddocdoc.JinryoTreatments({"D1,김의사", "D2,이의사"}, 2, False))
+        Ddocdoc.AccessToken = token
+        Assert.NotNull(shown)
+        Assert.False(synced)
+        Assert.Equal({"D1", "D2"}, TreatmentKeys())
     End Sub
 
     <Fact>

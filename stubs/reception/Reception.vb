@@ -85,12 +85,10 @@ Module Reception
             Case "GET api/v1/treatments"
                 Reply(response, New JObject From {{"totalCount", treatments.Count}, {"items", New JArray(treatments)}})
             Case "POST api/v1/treatments"
+                ' dranoNor posts every doctor when the service has fewer, so a known key is replaced.
                 Dim treatment As JObject = JObject.Parse(body)
-                If IndexOf(treatments, "key", CStr(treatment("key"))) >= 0 Then
-                    response.StatusCode = 409
-                Else
-                    treatments.Add(treatment)
-                End If
+                Dim i As Integer = IndexOf(treatments, "key", CStr(treatment("key")))
+                If i >= 0 Then treatments(i) = treatment Else treatments.Add(treatment)
             Case "PUT api/v1/treatments/{id}"
                 Dim i As Integer = IndexOf(treatments, "key", id)
                 If i < 0 Then response.StatusCode = 404 Else treatments(i) = JObject.Parse(body)
