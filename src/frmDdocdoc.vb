@@ -58,6 +58,8 @@ Public Class frmDdocdoc
             dataStream = response.GetResponseStream()
             reader = New StreamReader(dataStream)
             displayString = reader.ReadToEnd()
+            reader.Close()
+            response.Close()
             If displayString <> "[]" Then
                 Dim array As JArray = JArray.Parse(displayString)
 
@@ -180,7 +182,7 @@ Public Class frmDdocdoc
             Chart = dt.Rows(0)("wj_chart")
             cSuname = dt.Rows(0)("wj_cSuname")
             Jumin = dt.Rows(0)("wjjumin")
-            saup = Strings.Left(dt.Rows(0)("bhinfo"), 2)
+            saup = Strings.Left(dt.Rows(0)("bhinfo") & "", 2)
             singyu = "0"
             wjUpdate(Chart, DdocdocID)
             jupsuRoute(JupsuID, Chart, cSuname, Jinryo, Jumin, JupsuTime, userName, Kwamok, saup, Sayu, singyu, visitType)
@@ -298,6 +300,8 @@ Public Class frmDdocdoc
                     sql += " '2')"
                 Case "VIDEO"
                     sql += " '3')"
+                Case Else
+                    sql += " '')"
             End Select
             My_EXECUTE(myCon, sql, WSREC.DBDir)
 

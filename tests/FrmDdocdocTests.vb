@@ -96,9 +96,20 @@ Public Class FrmDdocdocTests
         Assert.Empty(Rows("SELECT * FROM tempwj").Rows)
     End Sub
 
+    <Fact>
+    Public Sub NewReceipt_OfAKnownPatientWithNoInsuranceEntry_WritesAReception()
+        AddDoctor("D1", "김의사")
+        AddPatient("100", "user-1")
+        Execute("DELETE FROM bh")
+        QueueJob("NEW_RECEIPT", "r13", "user-1", "D1", False)
+        PollJobs()
+        Assert.Equal("", Reception("r13")("jd_yuhyung"))
+    End Sub
+
     <Theory>
     <InlineData("VIDEO", "3")>
     <InlineData("PHONE", "2")>
+    <InlineData(Nothing, "")>
     Public Sub NewReceipt_MarksTheVisitType(visitType As String, ddnonftf As String)
         AddDoctor("D1", "김의사")
         AddPatient("100", "user-1")
