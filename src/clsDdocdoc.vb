@@ -20,9 +20,9 @@ Public Class clsDdocdoc
     Public Sub DdocdocShow(tUsrR As pelnodexVarSetup.clsVarSetup.userRecord, ByVal AccessToken As String, APIUrl As String, clsDdocdoc As Object)
 
 
-        Dim evc As New frmDdocdoc
+        Dim trayForm As New frmDdocdoc
 
-        With evc
+        With trayForm
             .cUsrR = tUsrR
             .myCon = con
 
