@@ -29,7 +29,7 @@ Public Class frmDdocdoc
         Timer1.Start()
     End Sub
 
-    Public Function JopsAPI()
+    Public Function JobsAPI()
         Dim request As WebRequest
         Dim response As WebResponse
 
@@ -342,7 +342,7 @@ Public Class frmDdocdoc
 
     Private Sub Timer1_Tick(sender As Object, e As EventArgs) Handles Timer1.Tick
         If WSREC.DdocdocUsePC = "Y" Then
-            JopsAPI()
+            JobsAPI()
         End If
     End Sub
 
