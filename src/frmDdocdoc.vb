@@ -223,9 +223,9 @@ Public Class frmDdocdoc
         ChYmd = BHSearch(Chart)
 
         JinchalSaup = JinchalSaupSeek(Jinchal, Ymd, Kwamok)
-        Dim Jupsutime_ As DateTime = Convert.ToDateTime(JupsuTime)
-        Jupsutime_ = Jupsutime_.AddHours(9)
-        Dim JupsuTime_temp As String = Jupsutime_.ToString("yyyyMMddHHmmss")
+        Dim JupsuDate As DateTime = Convert.ToDateTime(JupsuTime)
+        JupsuDate = JupsuDate.AddHours(9)
+        Dim JupsuYmdTime As String = JupsuDate.ToString("yyyyMMddHHmmss")
 
         sql = String.Format(" SELECT wj_etc14 FROM wj WHERE wj_chart = '{0}'", Chart)
         dt = My_SELECT(myCon, sql, WSREC.DBDir)
@@ -276,7 +276,7 @@ Public Class frmDdocdoc
                      jd_etc3, jd_etc4, jd_etc14, jd_etc15, jd_ddnonftf) 
                     VALUES (
                     '{0}', '{1}', '{2}', '{3}', '{4}', '0', '{5}', '',
-                    '{6}', '{7}', '0', '{8}', '{9}', '{10}', 'DdocDoc', '', '', '0',  '',  ", Strings.Left(JupsuTime_temp, 8), Mid(JupsuTime_temp, 9, 6), Chart, Jinchal, JinchalSaup, Suname, WjAuto, Nai, Yuhyung, ChYmd, Sayu)
+                    '{6}', '{7}', '0', '{8}', '{9}', '{10}', 'DdocDoc', '', '', '0',  '',  ", Strings.Left(JupsuYmdTime, 8), Mid(JupsuYmdTime, 9, 6), Chart, Jinchal, JinchalSaup, Suname, WjAuto, Nai, Yuhyung, ChYmd, Sayu)
             If UCase(WSREC.Setup61) = "Y" Then
                 If Yuhyung = "05" Or RevisitHold = True Then
                     sql += " 'N', "
